@@ -12,7 +12,7 @@ Module MR
             Host.removeClient(sender)
         Else
             Dim messageTemporary As String
-            messageTemporary = dessasembledMessage(0) + ": " + dessasembledMessage(0)
+            messageTemporary = dessasembledMessage(1) + ": " + dessasembledMessage(0)
             Host.getMessage(messageTemporary)
         End If
     End Sub

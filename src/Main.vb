@@ -131,8 +131,9 @@ Public Class ConnectedClient
                         strBuilder.Append(message)
                     End If
 
-                    ' Receives the whole decoded chunk, delimiters included, not the split pieces.
-                    Call MR.Message(Me, message)
+                    ' Receives the whole decoded chunk, delimiters included, not the split pieces. It runs
+                    ' on the parent form's UI thread, so that MR's Host is the window on screen.
+                    mParentForm.Invoke(New Action(Of ConnectedClient, String)(AddressOf MR.Message), Me, message)
                 Else
                     'the connection was closed, stop reading
                     Exit While
