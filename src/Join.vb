@@ -20,6 +20,7 @@ Public Class Join
     ''' The DISCONNECT line has to go out before Application.Exit tears everything down.
     ''' </summary>
     Private Sub Main_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+        If e.CloseReason = CloseReason.ApplicationExitCall Then Exit Sub 'Application.Exit raises this closing again
         Try
             'Welcome/Goodbye message
             SendMessage("DISCONNECT|" & strUsername)

@@ -188,6 +188,7 @@ Public Class Host
     ''' The listen and read threads are background threads, so they end with the process.
     ''' </summary>
     Private Sub Host_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+        If e.CloseReason = CloseReason.ApplicationExitCall Then Exit Sub 'Application.Exit raises this closing again
         Application.Exit() 'Windows Taskmanager still running-bug fixing
     End Sub
     Private Sub Main_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
