@@ -25,23 +25,13 @@ Public Class ChatTests
     <Fact>
     Public Sub ClientLineIsListedOnTheHostAsNameColonText()
         JoinAsBob()
-        Dim before = Ui(Function() Forms.Host.lstJMessages.Items.Count)
-        Ui(Sub()
-               EnterLine(Forms.Join.txtMessage, "")
-               EnterLine(Forms.Join.txtMessage, "hi all")
-           End Sub)
-        Assert.Equal({"bob: hi all"}, AddedTo(Function() Forms.Host.lstJMessages, before))
+        Assert.Equal({"bob: hi all"}, EnterEmptyThenLine(Function() Forms.Join.txtMessage, Function() Forms.Host.lstJMessages, "hi all"))
     End Sub
 
     <Fact>
     Public Sub HostLineReachesTheClientAsServerColonText()
         JoinAsBob()
-        Dim before = Ui(Function() Forms.Join.lstMessages.Items.Count)
-        Ui(Sub()
-               EnterLine(Forms.Host.txtMessage, "")
-               EnterLine(Forms.Host.txtMessage, "hello")
-           End Sub)
-        Assert.Equal({"Server: hello"}, AddedTo(Function() Forms.Join.lstMessages, before))
+        Assert.Equal({"Server: hello"}, EnterEmptyThenLine(Function() Forms.Host.txtMessage, Function() Forms.Join.lstMessages, "hello"))
     End Sub
 
     <Fact>

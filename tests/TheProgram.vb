@@ -96,6 +96,16 @@ Friend Module TheProgram
         Raise(box, "OnKeyUp", New KeyEventArgs(Keys.Enter))
     End Sub
 
+    ''' <summary>Presses Enter on the empty box, then enters a line; returns what the list adds.</summary>
+    Function EnterEmptyThenLine(box As Func(Of TextBox), list As Func(Of ListBox), line As String) As String()
+        Dim before = Ui(Function() list().Items.Count)
+        Ui(Sub()
+               EnterLine(box(), "")
+               EnterLine(box(), line)
+           End Sub)
+        Return AddedTo(list, before)
+    End Function
+
     ''' <summary>Calls a control's protected On... method, as the window system does.</summary>
     Sub Raise(control As Control, onEvent As String, e As EventArgs)
         control.GetType().GetMethod(onEvent, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(control, {e})
