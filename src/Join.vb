@@ -32,14 +32,14 @@ Public Class Join
     Private Sub Main_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         strUsername = InputBox("Please enter username:") ' Tool GUI promting for username
 
-        'Connect back to localhost
-        client = New TcpClient("127.0.0.1", 2303)
-
         Try
+            'Connect back to localhost
+            client = New TcpClient("127.0.0.1", 2303)
             'Welcome/Goodbye message
             SendMessage("CONNECT|" & strUsername) 'Join to server message
         Catch ex As Exception
             Application.Exit()
+            Exit Sub
         End Try
 
         'access network stream and use beginread, passing in our readBuffer
@@ -63,7 +63,7 @@ Public Class Join
             Dim message As String = System.Text.Encoding.UTF8.GetString(readBuffer, 0, bytesRead)
             ' Each read becomes one list entry. Text over 255 bytes appears as several entries,
             ' and several messages arriving together appear as one.
-            messageReceived(message)
+            Me.Invoke(New Action(Of String)(AddressOf messageReceived), message)
         Else
             'the connection was closed, stop reading
             Exit Sub

@@ -1,9 +1,39 @@
 Imports System.Net.Sockets
+Imports System.Threading
 Imports TCPIP.My
 Imports Xunit
 
 <TestCaseOrderer("TCPIP.Tests.WrittenOrder", "TCPIP.Tests")>
 Public Class ChatTests
+
+    ' First, as nothing listens yet: with no host, the Client asks the program to exit, which the
+    ' menu cancels here so that the run goes on. An error let out of Load would reach ThreadException.
+    <Fact>
+    Public Sub JoinConnectsAndTheHostKnowsItsName()
+        Dim exits = 0
+        Dim thrown As Exception = Nothing
+        Dim stay As FormClosingEventHandler = Sub(sender, e)
+                                                  e.Cancel = True
+                                                  exits += 1
+                                              End Sub
+        Dim caught As ThreadExceptionEventHandler = Sub(sender, e) thrown = e.Exception
+        Ui(Sub()
+               AddHandler Forms.Menu.FormClosing, stay
+               AddHandler System.Windows.Forms.Application.ThreadException, caught
+           End Sub)
+        ClickJoinAsBob()
+        Ui(Sub()
+               RemoveHandler Forms.Menu.FormClosing, stay
+               RemoveHandler System.Windows.Forms.Application.ThreadException, caught
+               Forms.Join.Dispose()
+           End Sub)
+        Assert.Null(thrown)
+        Assert.Equal(1, exits)
+
+        JoinAsBob()
+        Assert.True(Ui(Function() Forms.Join.Visible AndAlso Forms.Join.Text = "TCP/IP - Client"))
+        Assert.Null(Ui(Function() Forms.Host.GetClientByName("nobody")))
+    End Sub
 
     <Fact>
     Public Sub HostListensOnPort2303AndListsEachConnection()
@@ -16,13 +46,6 @@ Public Class ChatTests
     End Sub
 
     <Fact>
-    Public Sub JoinConnectsAndTheHostKnowsItsName()
-        JoinAsBob()
-        Assert.True(Ui(Function() Forms.Join.Visible AndAlso Forms.Join.Text = "TCP/IP - Client"))
-        Assert.Null(Ui(Function() Forms.Host.GetClientByName("nobody")))
-    End Sub
-
-    <Fact>
     Public Sub ClientLineIsListedOnTheHostAsNameColonText()
         JoinAsBob()
         Assert.Equal({"bob: hi all"}, EnterEmptyThenLine(Function() Forms.Join.txtMessage, Function() Forms.Host.lstJMessages, "hi all"))
@@ -32,6 +55,14 @@ Public Class ChatTests
     Public Sub HostLineReachesTheClientAsServerColonText()
         JoinAsBob()
         Assert.Equal({"Server: hello"}, EnterEmptyThenLine(Function() Forms.Host.txtMessage, Function() Forms.Join.lstMessages, "hello"))
+        ' The Client window lists it on its own UI thread, so not while that thread is busy.
+        Dim before = Ui(Function() Forms.Join.lstMessages.Items.Count)
+        Assert.Equal(before, Ui(Function()
+                                    EnterLine(Forms.Host.txtMessage, "busy")
+                                    Thread.Sleep(1000)
+                                    Return Forms.Join.lstMessages.Items.Count
+                                End Function))
+        Assert.Equal({"Server: busy"}, AddedTo(Function() Forms.Join.lstMessages, before))
     End Sub
 
     <Fact>

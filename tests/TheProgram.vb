@@ -69,10 +69,16 @@ Friend Module TheProgram
            End Sub)
     End Sub
 
-    ''' <summary>Clicks Join on the menu and answers the name prompt with bob, unless the Client
-    ''' window is open already; then waits until the host knows bob.</summary>
+    ''' <summary>Starts the Host, joins as bob and waits until the host knows bob.</summary>
     Sub JoinAsBob()
         StartHost()
+        ClickJoinAsBob()
+        Assert.True(WaitFor(Function() Forms.Host.GetClientByName("bob") IsNot Nothing))
+    End Sub
+
+    ''' <summary>Clicks Join on the menu and answers the name prompt with bob, unless the Client
+    ''' window is open already.</summary>
+    Sub ClickJoinAsBob()
         Ui(Sub()
                If Forms.Join.Visible Then Exit Sub
                Dim answer As New Windows.Forms.Timer() With {.Interval = 50}
@@ -87,7 +93,6 @@ Friend Module TheProgram
                Forms.Menu.Show()
                Forms.Menu.btnJoin.PerformClick()
            End Sub)
-        Assert.True(WaitFor(Function() Forms.Host.GetClientByName("bob") IsNot Nothing))
     End Sub
 
     ''' <summary>Types a line into a text box and presses Enter, which raises the box's KeyUp.</summary>
