@@ -135,7 +135,9 @@ Public Class ConnectedClient
                     ' on the parent form's UI thread, so that MR's Host is the window on screen.
                     mParentForm.Invoke(New Action(Of ConnectedClient, String)(AddressOf MR.Message), Me, message)
                 Else
-                    'the connection was closed, stop reading
+                    'the connection was closed: close our end, drop it from the host's list and stop reading
+                    Me.mClient.Close()
+                    mParentForm.Invoke(New Action(Of ConnectedClient)(AddressOf mParentForm.removeClient), Me)
                     Exit While
                 End If
 
@@ -215,7 +217,7 @@ Public Class Host
             'ALWAYS run newly connected client objects on theird own thread unless you are ok with single threaded servers
             Dim connectedClient As New ConnectedClient(client, Me)
             'treat it like normal
-            clients.Add(connectedClient)
+            Me.Invoke(New Action(Of ConnectedClient)(AddressOf clients.Add), connectedClient) 'on the UI thread, where the list is read and changed
         End While
     End Sub
 
