@@ -132,8 +132,8 @@ Public Class ConnectedClient
                     End If
 
                     ' Receives the whole decoded chunk, delimiters included, not the split pieces. It runs
-                    ' on the parent form's UI thread, so that MR's Host is the window on screen.
-                    mParentForm.Invoke(New Action(Of ConnectedClient, String)(AddressOf MR.Message), Me, message)
+                    ' on the parent form's UI thread, so that MessageResponder's Host is the window on screen.
+                    mParentForm.Invoke(New Action(Of ConnectedClient, String)(AddressOf MessageResponder.Message), Me, message)
                 Else
                     'the connection was closed: close our end, drop it from the host's list and stop reading
                     Me.mClient.Close()

@@ -1,4 +1,4 @@
-Module MR
+Module MessageResponder
     Public Sub Message(ByVal sender As ConnectedClient, ByVal message As String)
         'Function for responding to messages
         Dim dessasembledMessage As String()
