@@ -20,7 +20,7 @@ Partial Class Host
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Me.txtMessage = New System.Windows.Forms.TextBox
-        Me.lstJMessages = New System.Windows.Forms.ListBox
+        Me.lstMessages = New System.Windows.Forms.ListBox
         Me.SuspendLayout()
         '
         'txtMessage
@@ -30,14 +30,14 @@ Partial Class Host
         Me.txtMessage.Size = New System.Drawing.Size(610, 20)
         Me.txtMessage.TabIndex = 0
         '
-        'lstJMessages
+        'lstMessages
         '
-        Me.lstJMessages.FormattingEnabled = True
-        Me.lstJMessages.Location = New System.Drawing.Point(12, 14)
-        Me.lstJMessages.Name = "lstJMessages"
-        Me.lstJMessages.Size = New System.Drawing.Size(610, 394)
-        Me.lstJMessages.TabIndex = 2
-        Me.lstJMessages.TabStop = False
+        Me.lstMessages.FormattingEnabled = True
+        Me.lstMessages.Location = New System.Drawing.Point(12, 14)
+        Me.lstMessages.Name = "lstMessages"
+        Me.lstMessages.Size = New System.Drawing.Size(610, 394)
+        Me.lstMessages.TabIndex = 2
+        Me.lstMessages.TabStop = False
         '
         'Host
         '
@@ -45,7 +45,7 @@ Partial Class Host
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(634, 448)
         Me.Controls.Add(Me.txtMessage)
-        Me.Controls.Add(Me.lstJMessages)
+        Me.Controls.Add(Me.lstMessages)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedSingle
         Me.KeyPreview = True
         Me.MaximizeBox = False
@@ -59,6 +59,6 @@ Partial Class Host
 
     End Sub
     Friend WithEvents txtMessage As System.Windows.Forms.TextBox
-    Friend WithEvents lstJMessages As System.Windows.Forms.ListBox
+    Friend WithEvents lstMessages As System.Windows.Forms.ListBox
 
 End Class

@@ -263,6 +263,6 @@ Public Class Host
     ''' This touches a control, so it must be called on the UI thread.
     ''' </summary>
     Public Sub getMessage(ByVal strMessage As String)
-        lstJMessages.Items.Add(strMessage)
+        lstMessages.Items.Add(strMessage)
     End Sub
 End Class

@@ -48,7 +48,7 @@ Public Class ChatTests
     <Fact>
     Public Sub ClientLineIsListedOnTheHostAsNameColonText()
         JoinAsBob()
-        Assert.Equal({"bob: hi all"}, EnterEmptyThenLine(Function() Forms.Join.txtMessage, Function() Forms.Host.lstJMessages, "hi all"))
+        Assert.Equal({"bob: hi all"}, EnterEmptyThenLine(Function() Forms.Join.txtMessage, Function() Forms.Host.lstMessages, "hi all"))
     End Sub
 
     <Fact>
@@ -76,9 +76,9 @@ Public Class ChatTests
             AddHandler carol.dataReceived, Sub(sender, piece) pieces.Enqueue(piece)
 
             ' One delimiter raises nothing; wait until the host has listed the chunk before the next.
-            Dim before = Ui(Function() Forms.Host.lstJMessages.Items.Count)
+            Dim before = Ui(Function() Forms.Host.lstMessages.Items.Count)
             Send(peer, "a" & vbCr & "b|carol")
-            Assert.Equal({"carol: a" & vbCr & "b"}, AddedTo(Function() Forms.Host.lstJMessages, before))
+            Assert.Equal({"carol: a" & vbCr & "b"}, AddedTo(Function() Forms.Host.lstMessages, before))
             Send(peer, "c" & vbCr & "d" & vbCr & "e" & vbCr & "f|carol")
             Assert.True(WaitFor(Function() pieces.Count >= 2))
             Assert.Equal({"d", "e"}, pieces.ToArray())
