@@ -19,7 +19,7 @@ Public Class Join
     ''' <summary>
     ''' The DISCONNECT line has to go out before Application.Exit tears everything down.
     ''' </summary>
-    Private Sub Main_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub Join_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         If e.CloseReason = CloseReason.ApplicationExitCall Then Exit Sub 'Application.Exit raises this closing again
         Try
             'Welcome/Goodbye message
@@ -29,7 +29,7 @@ Public Class Join
         End Try
         Application.Exit() 'Windows TaskManager still running bug resolved by shutting it all down
     End Sub
-    Private Sub Main_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub Join_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         strUsername = InputBox("Please enter username:") ' Tool GUI promting for username
 
         Try

@@ -193,7 +193,7 @@ Public Class Host
         If e.CloseReason = CloseReason.ApplicationExitCall Then Exit Sub 'Application.Exit raises this closing again
         Application.Exit() 'Windows Taskmanager still running-bug fixing
     End Sub
-    Private Sub Main_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub Host_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         'start our listner on the chat port
         listener = New TcpListener(System.Net.IPAddress.Any, 2303)
         ' Start throws if port 2303 is already bound. That happens before the listen thread
