@@ -10,7 +10,7 @@ Public Class Join
     Private Const BYTES_TO_READ = 255
 
     'holds data from the network stream
-    Private readBuffer(255) As Byte
+    Private readBuffer(BYTES_TO_READ) As Byte
     ''' <summary>
     ''' InputBox returns "" when cancelled, so the name can stay empty.
     ''' </summary>
